@@ -246,7 +246,7 @@ Public Class RWSProxy
     ' ******************************************************************************** '
     ' *********************        InvokeCall        ***************************** '
     ' ******************************************************************************** '
-    Public Function InvokeCall() As Object Implements solrero.IWebProxy.IWSProxy.Invoke
+    Public Function InvokeCall() As Object Implements solrero.IWebProxy.IWSProxy.InvokeCall
         Dim rvalue As Object
         Dim wspTimer As New solrero.Timers.StdTimer
         ' Started just before the call, so the measured time covers only wsp.InvokeCall and not
