@@ -2,9 +2,16 @@
  * Does the host's part for the libraries, and no more:
  *   proxy <wsdl location> <operation> [values...]   builds the proxy in an AppDomain of its own,
  *       lists what it offers and calls the operation with the values
+ *   chart <path of a Chart.dll> <csv file> [height width]   builds the chart of that part from the
+ *       CSV file (a header line with the column names, then one line a row)
  */
 using System;
+using System.Data;
 using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using solrero.Chart;
 using solrero.IWebProxy;
 using solrero.WebResult;
 
@@ -16,7 +23,10 @@ namespace example
 		{
 			if (args.Length >= 3 && args[0] == "proxy")
 				return Proxy(args);
+			if (args.Length >= 3 && args[0] == "chart")
+				return Chart(args);
 			Console.Error.WriteLine("usage: example proxy <wsdl location> <operation> [values...]");
+			Console.Error.WriteLine("       example chart <path of a Chart.dll> <csv file> [height width]");
 			return 2;
 		}
 
@@ -52,6 +62,31 @@ namespace example
 				Console.WriteLine("Error: " + proxy.ErrorMsg);
 				return 1;
 			}
+		}
+
+		static int Chart(string[] args)
+		{
+			string dll = Path.GetFullPath(args[1]);
+			Type type = Assembly.LoadFrom(dll).GetTypes().First(t => typeof(obnetoChart).IsAssignableFrom(t));
+			obnetoChart chart = (obnetoChart)Activator.CreateInstance(type);
+
+			DataTable table = new DataTable();
+			string[] lines = File.ReadAllLines(args[2]).Where(l => l.Trim() != "").ToArray();
+			foreach (string name in lines[0].Split(','))
+				table.Columns.Add(name.Trim());
+			foreach (string line in lines.Skip(1))
+				table.Rows.Add(line.Split(',').Select(v => v.Trim()).ToArray());
+			chart.DataSet = new DataSet();
+			chart.DataSet.Tables.Add(table);
+
+			chart.ChartDirectory = Path.GetDirectoryName(dll) + Path.DirectorySeparatorChar;
+			chart.GroupName = Path.GetFileNameWithoutExtension(args[2]);
+			chart.ChartHeight = args.Length >= 5 ? int.Parse(args[3]) : 400;
+			chart.ChartWidth = args.Length >= 5 ? int.Parse(args[4]) : 600;
+			Console.WriteLine("BuildChart: " + chart.BuildChart());
+			Console.WriteLine("ChartName: " + chart.ChartName);
+			Console.WriteLine("ChartHeight: " + chart.ChartHeight);
+			return 0;
 		}
 	}
 

@@ -2,7 +2,7 @@ Imports System.Math
 Imports System.Drawing.Imaging
 
 Public Class RptChart
-    Inherits solrero.Chart.obnetoChart
+    Implements solrero.Chart.obnetoChart
 
     ''' <summary>
     ''' Source rows are read from the first table only and need "Test Name" and "Execution Result"
@@ -19,7 +19,7 @@ Public Class RptChart
     Private mChartHeight As Integer
     Private mChartWidth As Integer
 
-    Public Property DataSet() As DataSet
+    Public Property DataSet() As DataSet Implements solrero.Chart.obnetoChart.DataSet
         Get
             Return mDataSet
         End Get
@@ -28,7 +28,7 @@ Public Class RptChart
         End Set
     End Property
 
-    Public Property GroupName() As String
+    Public Property GroupName() As String Implements solrero.Chart.obnetoChart.GroupName
         Get
             Return mGroupName
         End Get
@@ -37,7 +37,7 @@ Public Class RptChart
         End Set
     End Property
 
-    Public Property ChartDirectory() As String
+    Public Property ChartDirectory() As String Implements solrero.Chart.obnetoChart.ChartDirectory
         Get
             Return mChartDirectory
         End Get
@@ -47,7 +47,7 @@ Public Class RptChart
         End Set
     End Property
 
-    Public ReadOnly Property ChartName() As String
+    Public ReadOnly Property ChartName() As String Implements solrero.Chart.obnetoChart.ChartName
         Get
             Return mChartName
         End Get
@@ -56,7 +56,7 @@ Public Class RptChart
     ''' <summary>
     ''' BuildChart may lower this value, so read it after the call to get the height actually used.
     ''' </summary>
-    Public Property ChartHeight() As Integer
+    Public Property ChartHeight() As Integer Implements solrero.Chart.obnetoChart.ChartHeight
         Get
             Return mChartHeight
         End Get
@@ -65,7 +65,7 @@ Public Class RptChart
         End Set
     End Property
 
-    Public Property ChartWidth() As Integer
+    Public Property ChartWidth() As Integer Implements solrero.Chart.obnetoChart.ChartWidth
         Get
             Return mChartWidth
         End Get
@@ -78,7 +78,7 @@ Public Class RptChart
         MyBase.New()
     End Sub
 
-    Public Function BuildChart() As Boolean
+    Public Function BuildChart() As Boolean Implements solrero.Chart.obnetoChart.BuildChart
 
         ' Starts with an empty-name placeholder, so index 0 never stands for a real test and real
         ' tests start at index 1.
@@ -140,7 +140,7 @@ Public Class RptChart
             ' Rounds the metric minus one down to a multiple of ten and keeps the lowest value,
             ' never below 0. For example, 93% gives 92\10*10 = 90, so MinY stays 80, while 75%
             ' lowers it to 70.
-            MinY = Max(Min(MinY, (TestMetric(i) - 1) \ 10 * 10), 0)
+            MinY = Max(Min(MinY, ((TestMetric(i) - 1) \ 10) * 10), 0)
 
             tmpSerie = Chart.ChartGroups.ChartGroupsCollection(0).ChartData.SeriesList.AddNewSeries
             tmpSerie.Label = CurrentTestName(i)
@@ -187,5 +187,6 @@ Public Class RptChart
         System.IO.File.Move(mChartName, mChartName & ".jpg")
         mChartName &= ".jpg"
         Chart.SaveImage(mChartName, ImageFormat.Jpeg)
+        Return True
     End Function
 End Class

@@ -1,8 +1,8 @@
 Public Class RptChart
-    Inherits solrero.Chart.obnetoChart
+    Implements solrero.Chart.obnetoChart
 #Region "Member Properties"
     Private mDataSet As DataSet
-    Public Property DataSet() As DataSet
+    Public Property DataSet() As DataSet Implements solrero.Chart.obnetoChart.DataSet
         Get
             Return mDataSet
         End Get
@@ -11,7 +11,7 @@ Public Class RptChart
         End Set
     End Property
     Private mGroupName As String
-    Public Property GroupName() As String
+    Public Property GroupName() As String Implements solrero.Chart.obnetoChart.GroupName
         Get
             Return mGroupName
         End Get
@@ -24,7 +24,7 @@ Public Class RptChart
     ''' directory separator.
     ''' </summary>
     Private mChartDirectory As String
-    Public Property ChartDirectory() As String
+    Public Property ChartDirectory() As String Implements solrero.Chart.obnetoChart.ChartDirectory
         Get
             Return mChartDirectory
         End Get
@@ -37,13 +37,13 @@ Public Class RptChart
     ''' it.
     ''' </summary>
     Private mChartName As String
-    Public ReadOnly Property ChartName() As String
+    Public ReadOnly Property ChartName() As String Implements solrero.Chart.obnetoChart.ChartName
         Get
             Return mChartName
         End Get
     End Property
     Private mChartHeight As Integer
-    Public Property ChartHeight() As Integer
+    Public Property ChartHeight() As Integer Implements solrero.Chart.obnetoChart.ChartHeight
         Get
             Return mChartHeight
         End Get
@@ -52,7 +52,7 @@ Public Class RptChart
         End Set
     End Property
     Private mChartWidth As Integer
-    Public Property ChartWidth() As Integer
+    Public Property ChartWidth() As Integer Implements solrero.Chart.obnetoChart.ChartWidth
         Get
             Return mChartWidth
         End Get
@@ -66,7 +66,7 @@ Public Class RptChart
     'Purpose:    This function builds a response time chart from the data set
     '            and saves it as an image in the temp directory.
     '*******************************************************************************
-    Public Function BuildChart() As Boolean
+    Public Function BuildChart() As Boolean Implements solrero.Chart.obnetoChart.BuildChart
         Dim C1Chart1 As C1.Win.C1Chart.C1Chart
         Dim cnt As Integer
         Dim row As DataRow
@@ -165,6 +165,7 @@ Public Class RptChart
         FullSize.Height = mChartHeight
         FullSize.Width = mChartWidth
         C1Chart1.SaveImage(mChartName, Drawing.Imaging.ImageFormat.Jpeg)
+        Return True
     End Function
 
 End Class
