@@ -181,9 +181,6 @@ Public Class C1Chart
         Return {Low, High}
     End Function
 
-    ' Where each point is drawn, by group, series and point.
-    Private Points As New Dictionary(Of String, PointF)
-
     Public Sub SaveImage(ByVal FileName As String, ByVal Format As ImageFormat)
         Using Image As New Bitmap(Width, Height), G As Graphics = Graphics.FromImage(Image), Font As New Font(FontFamily.GenericSansSerif, 8)
             G.Clear(Color.White)
@@ -195,10 +192,10 @@ Public Class C1Chart
                 Top += 20
             End If
 
-            Dim AllSeries = ChartGroups.ChartGroupsCollection.SelectMany(Function(Group) Group.ChartData.SeriesList)
+            Dim AllSeries As List(Of ChartDataSeries) = ChartGroups.ChartGroupsCollection.SelectMany(Function(Group) Group.ChartData.SeriesList).ToList()
             If Legend.Visible Then
                 Dim Left As Single = 10
-                For s As Integer = 0 To AllSeries.Count() - 1
+                For s As Integer = 0 To AllSeries.Count - 1
                     G.FillRectangle(New SolidBrush(Colors(s Mod Colors.Length)), Left, Top + 2, 10, 10)
                     G.DrawString(AllSeries(s).Label, Font, Brushes.Black, Left + 12, Top)
                     Left += 24 + G.MeasureString(AllSeries(s).Label, Font).Width
@@ -229,12 +226,16 @@ Public Class C1Chart
             G.DrawString(ChartArea.AxisY.Text, Font, Brushes.Black, 0, 0, Centre)
             G.ResetTransform()
 
-            Points.Clear()
+            ' Where each point is drawn, by group, series and point.
+            Dim Points As New Dictionary(Of String, PointF)
             Dim Colour As Integer = 0
             For g_ As Integer = 0 To ChartGroups.ChartGroupsCollection.Count - 1
                 Dim Group As ChartGroup = ChartGroups(g_)
                 Dim List As ChartDataSeriesCollection = Group.ChartData.SeriesList
-                Dim Slots As Integer = Math.Max(1, List.Select(Function(Series) Series.Y.Values.Length).DefaultIfEmpty(1).Max())
+                ' In a bar group the series stand side by side in each point's slot, filling ClusterWidth percent of it.
+                Dim Slot As Single = Plot.Width / Math.Max(1, List.Select(Function(Series) Series.Y.Values.Length).DefaultIfEmpty(1).Max())
+                Dim Cluster As Single = Slot * Group.Bar.ClusterWidth / 100
+                Dim BarWidth As Single = Cluster / Math.Max(1, List.Count)
                 For s As Integer = 0 To List.Count - 1
                     Dim Brush As New SolidBrush(Colors(Colour Mod Colors.Length))
                     Colour += 1
@@ -242,9 +243,6 @@ Public Class C1Chart
                     For p As Integer = 0 To List(s).Y.Values.Length - 1
                         Dim At As PointF
                         If Group.ChartType = "Bar" Then
-                            ' The series stand side by side in each point's slot, filling ClusterWidth percent of it.
-                            Dim Slot As Single = Plot.Width / Slots, Cluster As Single = Slot * Group.Bar.ClusterWidth / 100
-                            Dim BarWidth As Single = Cluster / List.Count
                             At = New PointF(Plot.Left + p * Slot + (Slot - Cluster) / 2 + (s + 0.5F) * BarWidth, ToY(List(s).Y.Values(p)))
                             G.FillRectangle(Brush, At.X - BarWidth / 2, At.Y, BarWidth, ToY(Y(0)) - At.Y)
                         Else
