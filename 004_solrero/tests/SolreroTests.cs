@@ -60,7 +60,7 @@ namespace solrero.Tests
 			host.Status += (source, e) => status = e.Status;
 			host.Send += (object source, ref sendEventArgs e) =>
 			{
-				wire = Encoding.ASCII.GetString((byte[])e.Msg).TrimEnd('\0');
+				wire = Encoding.ASCII.GetString((byte[])e.Msg);
 				e.BytesSent = wire.Length;
 			};
 			host.Receive += (object source, ref receiveEventArgs e) =>

@@ -48,7 +48,7 @@ namespace solrero.PlugIn
 		//constructor 
 		public sendEventArgs(byte[] bMsg) 
 		{
-			nMsg = new byte[bMsg.Length+1];
+			nMsg = new byte[bMsg.Length];
 			bMsg.CopyTo(nMsg,0);
 			iBytesSent = 0;//since no bytes have been sent yet
 		}
@@ -107,7 +107,7 @@ namespace solrero.PlugIn
 			// apart from the caller's buffer.
 			set
 			{
-				nMsg = new byte[value.Length + 1];
+				nMsg = new byte[value.Length];
 				value.CopyTo(nMsg, 0);
 			}
 		}
