@@ -94,9 +94,9 @@ Public Class RWSProxy
             If i = MethodNum Then Exit For
         Next m
 
-        ' If the loop runs out before reaching MethodNum, m is left on the last entry of mi, and
-        ' error 24077 is raised only when that entry's name differs from MethodName.
-        If m.Name <> MethodName Then
+        ' If the loop runs out before reaching MethodNum, m is left on the last entry of mi, so
+        ' error 24077 is raised then too, as when that entry's name differs from MethodName.
+        If m.Name <> MethodName Or i <> MethodNum Then
             Err.Raise(24077, "Method Name inconsistency")
         Else
             Ps = m.GetParameters
