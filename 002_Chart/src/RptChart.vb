@@ -187,6 +187,7 @@ Public Class RptChart
         System.IO.File.Move(mChartName, mChartName & ".jpg")
         mChartName &= ".jpg"
         Chart.SaveImage(mChartName, ImageFormat.Jpeg)
+        Chart.Dispose()
         Return True
     End Function
 End Class

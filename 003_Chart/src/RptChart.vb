@@ -165,6 +165,7 @@ Public Class RptChart
         FullSize.Height = mChartHeight
         FullSize.Width = mChartWidth
         C1Chart1.SaveImage(mChartName, Drawing.Imaging.ImageFormat.Jpeg)
+        C1Chart1.Dispose()
         Return True
     End Function
 

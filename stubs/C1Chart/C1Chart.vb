@@ -150,6 +150,7 @@ Public Class Legend
 End Class
 
 Public Class C1Chart
+    Inherits System.ComponentModel.Component
     Public Height As Integer
     Public Width As Integer
     Public ReadOnly Header As New Title
