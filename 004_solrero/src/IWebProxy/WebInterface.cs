@@ -27,7 +27,7 @@ namespace solrero.IWebProxy
 	
 	public interface IWSProxy
 	{
-		void Build(String wdsl, bool bRefresh);
+		void Build(String wsdl, bool bRefresh);
 
 		#region Properties
 		sAsm ProxyAssembly { get;}				// Proxy Assembly structure: Assembly name, methods available
@@ -43,7 +43,7 @@ namespace solrero.IWebProxy
 		#endregion
 
 		#region Helper 
-		ParmInfo GetParameters(string param, Int32 MethodNum); 
+		ParmInfo GetParameters(string MethodName, Int32 MethodNum); 
 		#endregion
 
 		#region executer rountines
