@@ -84,39 +84,38 @@ Public Class RptChart
         ' tests start at index 1.
         Dim CurrentTestName() As String = New String() {""}
         Dim TestMetric() As Single = Nothing
-        Dim VariableIndex As Integer = 0
+        Dim TestIndex As Integer = 0
         Dim MinY As Integer = 80
 
         Dim DataTable As DataTable = Me.mDataSet.Tables(0)
         Dim DataRow As DataRow
 
-        ' t1 counts passed runs and t2 counts all runs of the current test.
-        Dim t1 As Integer = 0
-        Dim t2 As Integer = 0
+        Dim Passed As Integer = 0
+        Dim Runs As Integer = 0
         For Each DataRow In DataTable.Rows
             ' Rows must be grouped by test name: a change of name closes the previous group, and a
             ' name that reappears later becomes a second bar. On the first row this stores 0 for
-            ' the placeholder, because t2 is still 0.
-            If (CurrentTestName(VariableIndex) <> DataRow("Test Name")) Then
-                ReDim Preserve TestMetric(VariableIndex)
-                TestMetric(VariableIndex) = 0
-                If (t2 > 0) Then TestMetric(VariableIndex) = t1 / t2 * 100
-                VariableIndex = VariableIndex + 1
-                t1 = 0
-                t2 = 0
-                ReDim Preserve CurrentTestName(VariableIndex)
-                CurrentTestName(VariableIndex) = CType(DataRow("Test Name"), String)
+            ' the placeholder, because Runs is still 0.
+            If (CurrentTestName(TestIndex) <> DataRow("Test Name")) Then
+                ReDim Preserve TestMetric(TestIndex)
+                TestMetric(TestIndex) = 0
+                If (Runs > 0) Then TestMetric(TestIndex) = Passed / Runs * 100
+                TestIndex = TestIndex + 1
+                Passed = 0
+                Runs = 0
+                ReDim Preserve CurrentTestName(TestIndex)
+                CurrentTestName(TestIndex) = CType(DataRow("Test Name"), String)
             End If
-            t2 = t2 + 1
+            Runs = Runs + 1
             ' Only the result "P" counts as passed; every other value counts as a failed run.
-            If (DataRow("Execution Result") = "P") Then t1 = t1 + 1
+            If (DataRow("Execution Result") = "P") Then Passed = Passed + 1
         Next
         ' The loop only closes a group when the name changes, so the last test's percentage is
         ' stored here.
-        ReDim Preserve TestMetric(VariableIndex)
-        TestMetric(VariableIndex) = 0
+        ReDim Preserve TestMetric(TestIndex)
+        TestMetric(TestIndex) = 0
 
-        If (t2 > 0) Then TestMetric(VariableIndex) = t1 / t2 * 100
+        If (Runs > 0) Then TestMetric(TestIndex) = Passed / Runs * 100
 
 
         Dim Chart As New C1.Win.C1Chart.C1Chart
@@ -145,7 +144,7 @@ Public Class RptChart
             tmpSerie = Chart.ChartGroups.ChartGroupsCollection(0).ChartData.SeriesList.AddNewSeries
             tmpSerie.Label = CurrentTestName(i)
             Dim data(0) As Single
-            data(0) = CType(TestMetric(i), Single)
+            data(0) = TestMetric(i)
             tmpSerie.Y.CopyDataIn(data)
             data(0) = 1
             tmpSerie.X.CopyDataIn(data)
