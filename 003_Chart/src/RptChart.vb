@@ -71,27 +71,20 @@ Public Class RptChart
         Dim cnt As Integer
         Dim row As DataRow
         Dim i As Integer
-        Dim ds As DataSet
         Dim dt As DataTable
         Dim ln As Integer
         Dim x(0) As Date
         Dim y(0) As Single
-        Dim AxisWidth As Integer
-        Dim FullSize As Size
-        Dim num As Integer
 
         'loop through the data
-
-        ds = mDataSet
 
         ' Starting at -1 means the first row lands at index 0. With an empty table, x and y keep
         ' their single default element, so one point at the default date and zero is plotted.
         ln = -1
 
-        dt = ds.Tables(0)
+        dt = mDataSet.Tables(0)
         For Each row In dt.Rows
             ln = ln + 1
-            num = num + 1
             ' Each row grows both arrays by one while keeping earlier values. This keeps x and y
             ' the same length, with matching indexes for date and elapsed time.
             ReDim Preserve x(ln)
@@ -137,8 +130,6 @@ Public Class RptChart
         s.X.CopyDataIn(x)
         s = Nothing
 
-        AxisWidth = 80
-
         C1Chart1.ChartArea.AxisY.Min = 0
         C1Chart1.ChartArea.AxisY.TickMinor = C1.Win.C1Chart.TickMarksEnum.None
         C1Chart1.ChartArea.AxisX.AnnotationRotation = 45
@@ -162,8 +153,6 @@ Public Class RptChart
         System.IO.File.Move(mChartName, mChartName & ".jpg")
         mChartName &= ".jpg"
 
-        FullSize.Height = mChartHeight
-        FullSize.Width = mChartWidth
         C1Chart1.SaveImage(mChartName, Drawing.Imaging.ImageFormat.Jpeg)
         C1Chart1.Dispose()
         Return True
