@@ -110,9 +110,7 @@ Public Class RWSProxy
                 parm.Name(parm.Count) = p.Name
                 ' Full type name, such as System.Int32, or System.String[] for a string array.
                 parm.ParameterType(parm.Count) = p.ParameterType.ToString()
-                With parm
-                    .Count += 1
-                End With
+                parm.Count += 1
             Next p
             Return parm
         End If
